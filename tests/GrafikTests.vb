@@ -74,17 +74,6 @@ Public Class GrafikTests
         Assert.Equal("", Font.TextEingabe(8, 0, 0, False, 2, "", Bild, Bild, GDI.OffScreenPointer(1), False, 64))
     End Sub
 
-    ''' <summary>
-    ''' Reads the current display mode through cWinAuf's own EnumDisplaySettings declaration.
-    ''' </summary>
-    Private Function Modus() As String
-        Dim Methode As MethodInfo = GetType(cWinAuf).GetMethod("EnumDisplaySettings", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim Argumente As Object() = {0, -1, Activator.CreateInstance(Methode.GetParameters()(2).ParameterType.GetElementType())}
-        Methode.Invoke(Nothing, Argumente)
-        Dim Feld = Function(Name As String) Argumente(2).GetType().GetField(Name).GetValue(Argumente(2))
-        Return Feld("dmPelsWidth") & "x" & Feld("dmPelsHeight") & "x" & Feld("dmBitsPerPel")
-    End Function
-
     <Fact>
     Sub AufloesungPruefenWechselnUndZurueck()
         Dim Screen As New cWinAuf

@@ -1,3 +1,5 @@
+Imports System.Reflection
+
 ''' <summary>
 ''' Test helpers: presses "Oky" on the information dialog that New FullScreenAPI shows, and
 ''' writes small files for the tests.
@@ -34,6 +36,27 @@ Module Hilfe
             BMP.Save(Datei, Imaging.ImageFormat.Png)
         End Using
         Return Datei
+    End Function
+
+    ''' <summary>
+    ''' Reads the current display mode through cWinAuf's own EnumDisplaySettings declaration.
+    ''' </summary>
+    Function Modus() As String
+        Dim Methode As MethodInfo = GetType(cWinAuf).GetMethod("EnumDisplaySettings", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim Argumente As Object() = {0, -1, Activator.CreateInstance(Methode.GetParameters()(2).ParameterType.GetElementType())}
+        Methode.Invoke(Nothing, Argumente)
+        Dim Feld = Function(Name As String) Argumente(2).GetType().GetField(Name).GetValue(Argumente(2))
+        Return Feld("dmPelsWidth") & "x" & Feld("dmPelsHeight") & "x" & Feld("dmBitsPerPel")
+    End Function
+
+    ''' <summary>
+    ''' Reads the cursor's display counter through cWinAuf's own ShowCursor declaration, and leaves
+    ''' it as it was.
+    ''' </summary>
+    Function Cursor() As Integer
+        Dim Methode As MethodInfo = GetType(cWinAuf).GetMethod("ShowCursor", BindingFlags.NonPublic Or BindingFlags.Static)
+        Cursor = CInt(Methode.Invoke(Nothing, New Object() {1})) - 1
+        Methode.Invoke(Nothing, New Object() {0})
     End Function
 
     Function ZeigeFenster() As Form
