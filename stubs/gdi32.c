@@ -50,14 +50,16 @@ static int on_x_error(Display *d, XErrorEvent *e)
     return previous_handler(d, e);
 }
 
+/* Opens the connection once; the error handler is put back in front of one that the program
+   (Mono's Windows Forms) installed since, which still gets the errors of its own connection. */
 static int open_display(void)
 {
-    if (dpy == NULL) {
-        dpy = XOpenDisplay(NULL);
-        if (dpy == NULL)
-            return 0;
-        previous_handler = XSetErrorHandler(on_x_error);
-    }
+    XErrorHandler handler;
+    if (dpy == NULL && (dpy = XOpenDisplay(NULL)) == NULL)
+        return 0;
+    handler = XSetErrorHandler(on_x_error);
+    if (handler != on_x_error)
+        previous_handler = handler;
     return 1;
 }
 
