@@ -20,19 +20,22 @@ enum { SRCCOPY = 0xCC0020, SRCAND = 0x8800C6, SRCINVERT = 0x660046 };
 
 typedef struct { int x, y; } POINT;
 
+/* A DC's pen or brush: the handle selected, its colour, and whether it draws nothing. */
+typedef struct { intptr_t handle; int color, null; } TOOL;
+
 typedef struct {
     int kind;
     /* DC: the drawable it draws on (None for a memory DC with no bitmap), its pen and brush. */
     Drawable drawable;
     int window;
     GC gc;
-    intptr_t bitmap, pen, brush;
-    int pen_color, pen_null, brush_color, brush_null;
+    intptr_t bitmap;
+    TOOL pen, brush;
     int text_color, bk_color, bk_mode, x, y;
     /* BITMAP */
     Pixmap pixmap;
     /* PEN, BRUSH */
-    int color, null;
+    int color;
 } Obj;
 
 static Display *dpy;
@@ -114,9 +117,9 @@ static intptr_t new_dc(Drawable drawable, int window)
     v.graphics_exposures = False;
     d->gc = XCreateGC(dpy, window ? drawable : DefaultRootWindow(dpy),
                       GCSubwindowMode | GCCapStyle | GCGraphicsExposures, &v);
-    d->pen = STOCK + 7;
-    d->brush = STOCK + 0;
-    d->brush_color = d->bk_color = 0xFFFFFF;
+    d->pen.handle = STOCK + 7;
+    d->brush.handle = STOCK + 0;
+    d->brush.color = d->bk_color = 0xFFFFFF;
     d->bk_mode = OPAQUE;
     return h;
 }
@@ -351,45 +354,28 @@ intptr_t GetStockObject(int index)
 int SelectObject(int hdc, int object)
 {
     Obj *d = get(hdc, DC), *o;
+    TOOL tool = { object, 0, 0 }, *slot;
     intptr_t old;
     if (d == NULL)
         return 0;
     if (object >= STOCK && object <= STOCK + NULL_PEN) {
         int n = object - STOCK;
-        if (n < WHITE_PEN) {
-            old = d->brush;
-            d->brush = object;
-            d->brush_color = stock_color(n);
-            d->brush_null = n == NULL_BRUSH;
-        } else {
-            old = d->pen;
-            d->pen = object;
-            d->pen_color = stock_color(n);
-            d->pen_null = n == NULL_PEN;
-        }
-        return old;
-    }
-    if ((o = get(object, BITMAP)) != NULL && !d->window) {
+        slot = n < WHITE_PEN ? &d->brush : &d->pen;
+        tool.color = stock_color(n);
+        tool.null = n == NULL_BRUSH || n == NULL_PEN;
+    } else if ((o = get(object, BITMAP)) != NULL && !d->window) {
         old = d->bitmap;
         d->bitmap = object;
         d->drawable = o->pixmap;
         return old;
-    }
-    if ((o = get(object, PEN)) != NULL) {
-        old = d->pen;
-        d->pen = object;
-        d->pen_color = o->color;
-        d->pen_null = 0;
-        return old;
-    }
-    if ((o = get(object, BRUSH)) != NULL) {
-        old = d->brush;
-        d->brush = object;
-        d->brush_color = o->color;
-        d->brush_null = 0;
-        return old;
-    }
-    return 0;
+    } else if ((o = get(object, PEN)) != NULL || (o = get(object, BRUSH)) != NULL) {
+        slot = o->kind == PEN ? &d->pen : &d->brush;
+        tool.color = o->color;
+    } else
+        return 0;
+    old = slot->handle;
+    *slot = tool;
+    return old;
 }
 
 int DeleteObject(int object)
@@ -496,15 +482,15 @@ static int shape(int hdc, int x1, int y1, int x2, int y2, int ellipse)
     int x = x1 < x2 ? x1 : x2, y = y1 < y2 ? y1 : y2, w = abs(x2 - x1), h = abs(y2 - y1);
     if (d == NULL)
         return 0;
-    if (!d->brush_null && w > 0 && h > 0) {
-        use(d, d->brush_color, GXcopy);
+    if (!d->brush.null && w > 0 && h > 0) {
+        use(d, d->brush.color, GXcopy);
         if (ellipse)
             XFillArc(dpy, d->drawable, d->gc, x, y, w, h, 0, 360 * 64);
         else
             XFillRectangle(dpy, d->drawable, d->gc, x, y, w, h);
     }
-    if (!d->pen_null && w > 0 && h > 0) {
-        use(d, d->pen_color, GXcopy);
+    if (!d->pen.null && w > 0 && h > 0) {
+        use(d, d->pen.color, GXcopy);
         if (ellipse)
             XDrawArc(dpy, d->drawable, d->gc, x, y, w - 1, h - 1, 0, 360 * 64);
         else
@@ -538,8 +524,8 @@ int LineTo(int hdc, int x, int y)
     Obj *d = target(hdc);
     if (d == NULL)
         return 0;
-    if (!d->pen_null) {
-        use(d, d->pen_color, GXcopy);
+    if (!d->pen.null) {
+        use(d, d->pen.color, GXcopy);
         XDrawLine(dpy, d->drawable, d->gc, d->x, d->y, x, y);
     }
     d->x = x;
@@ -560,12 +546,12 @@ int Polygon(int hdc, const POINT *points, int count)
         p[i].x = points[i % count].x;
         p[i].y = points[i % count].y;
     }
-    if (!d->brush_null) {
-        use(d, d->brush_color, GXcopy);
+    if (!d->brush.null) {
+        use(d, d->brush.color, GXcopy);
         XFillPolygon(dpy, d->drawable, d->gc, p, count, Complex, CoordModeOrigin);
     }
-    if (!d->pen_null) {
-        use(d, d->pen_color, GXcopy);
+    if (!d->pen.null) {
+        use(d, d->pen.color, GXcopy);
         XDrawLines(dpy, d->drawable, d->gc, p, count + 1, CoordModeOrigin);
     }
     free(p);

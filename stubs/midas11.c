@@ -5,7 +5,6 @@
  * engine's, modules' and samples' state. Nothing is heard: sounds play silently in real time, and
  * one line on standard error tells of each sound it starts or stops.
  */
-#include <time.h>
 #include <unistd.h>
 #include "wave.h"
 
@@ -20,13 +19,6 @@ typedef struct {
 
 static ENTRY table[ENTRIES];
 static int started, initialized, background, channels;
-
-static double now(void)
-{
-    struct timespec t;
-    clock_gettime(CLOCK_MONOTONIC, &t);
-    return t.tv_sec + t.tv_nsec / 1e9;
-}
 
 /* The entry of a live handle: a sample's sound lives until it is stopped or has played out. */
 static ENTRY *live(int handle, int kind)

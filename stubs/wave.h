@@ -1,9 +1,18 @@
 /*
- * Part of the sound stand-ins of stubs/ (winmm.c, midas11.c): reads the header of a RIFF/WAVE
- * file. Not a Windows or MIDAS file.
+ * Part of the sound stand-ins of stubs/ (winmm.c, midas11.c): their clock, and the header of a
+ * RIFF/WAVE file. Not a Windows or MIDAS file.
  */
 #include <stdio.h>
 #include <string.h>
+#include <time.h>
+
+/* Seconds on a clock that real time moves on. */
+static double now(void)
+{
+    struct timespec t;
+    clock_gettime(CLOCK_MONOTONIC, &t);
+    return t.tv_sec + t.tv_nsec / 1e9;
+}
 
 typedef struct { int channels, sample_rate, byte_rate, block_align; long data_size; } WAVE;
 

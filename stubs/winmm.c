@@ -5,7 +5,6 @@
  * from the file, and one line on standard error tells of each sound it starts or stops.
  */
 #include <stdlib.h>
-#include <time.h>
 #include <unistd.h>
 #include "wave.h"
 
@@ -13,13 +12,6 @@ enum { SND_ASYNC = 0x1, SND_LOOP = 0x8, SND_NOSTOP = 0x10 };
 enum { MCIERR_INVALID_DEVICE_NAME = 263, MCIERR_UNRECOGNIZED_KEYWORD = 259,
        MCIERR_UNRECOGNIZED_COMMAND = 261, MCIERR_FILE_NOT_FOUND = 275,
        MCIERR_DUPLICATE_ALIAS = 289, MCIERR_INVALID_FILE = 296 };
-
-static double now(void)
-{
-    struct timespec t;
-    clock_gettime(CLOCK_MONOTONIC, &t);
-    return t.tv_sec + t.tv_nsec / 1e9;
-}
 
 /* ---------------------------------------------------------------- sndPlaySoundA */
 
