@@ -12,10 +12,7 @@ Public Class FensterTests
 
     Sub New()
         API.ShowForms()
-        For A As Integer = 1 To 20
-            API.DoEvents()
-            Threading.Thread.Sleep(10)
-        Next
+        Ereignisse()
     End Sub
 
     Sub Dispose() Implements IDisposable.Dispose

@@ -63,11 +63,18 @@ Module Hilfe
         Dim Fenster As New Form With {.FormBorderStyle = FormBorderStyle.None, .BackColor = Color.Black,
             .StartPosition = FormStartPosition.Manual, .Location = New Point(100, 100), .ClientSize = New Size(200, 200)}
         Fenster.Show()
+        Ereignisse()
+        Return Fenster
+    End Function
+
+    ''' <summary>
+    ''' Lets a window that was just shown be mapped and painted before a test draws on it.
+    ''' </summary>
+    Sub Ereignisse()
         For A As Integer = 1 To 20
             Application.DoEvents()
             System.Threading.Thread.Sleep(10)
         Next
-        Return Fenster
-    End Function
+    End Sub
 
 End Module
