@@ -106,10 +106,10 @@ Public Class cGDI
     ''' </summary>
     Public Sub Deaktiviere()
 
-        DeleteObject(MemoryWinBitmap)
         DeleteDC(MemoryWinBuffer)
-        DeleteObject(MemoryBackBitmap)
+        DeleteObject(MemoryWinBitmap)
         DeleteDC(MemoryBackBuffer)
+        DeleteObject(MemoryBackBitmap)
 
     End Sub
 
@@ -122,20 +122,23 @@ Public Class cGDI
 
         Dim hPen As IntPtr
         Dim OldBuffer As IntPtr
+        Dim hOldPen As IntPtr
 
         hPen = CreatePen(PS_SOLID, 1, C)
         If Mode = False Then
             OldBuffer = GetDC(hWnd)
-            SelectObject(OldBuffer, hPen)
+            hOldPen = SelectObject(OldBuffer, hPen)
             MoveToEx(OldBuffer, X1, Y1, Nothing)
             ' GDI leaves out the end pixel of LineTo, so (X2, Y2) itself is not set.
             LineTo(OldBuffer, X2, Y2)
+            SelectObject(OldBuffer, hOldPen)
             DeleteObject(hPen)
             ReleaseDC(hWnd, OldBuffer)
         Else
-            SelectObject(hDC, hPen)
+            hOldPen = SelectObject(hDC, hPen)
             MoveToEx(hDC, X1, Y1, Nothing)
             LineTo(hDC, X2, Y2)
+            SelectObject(hDC, hOldPen)
             DeleteObject(hPen)
         End If
 
@@ -146,31 +149,37 @@ Public Class cGDI
         Dim hPen As IntPtr
         Dim hBrush As IntPtr
         Dim OldBuffer As IntPtr
+        Dim hOldPen As IntPtr
+        Dim hOldBrush As IntPtr
 
         hPen = CreatePen(PS_SOLID, 1, F)
         hBrush = CreateSolidBrush(B)
         If Mode = False Then
             OldBuffer = GetDC(hWnd)
-            SelectObject(OldBuffer, hPen)
+            hOldPen = SelectObject(OldBuffer, hPen)
             If Trans = False Then
-                SelectObject(OldBuffer, hBrush)
+                hOldBrush = SelectObject(OldBuffer, hBrush)
             Else
                 ' The stock null brush leaves the inside unpainted, so only the outline in colour
                 ' F is drawn.
-                SelectObject(OldBuffer, GetStockObject(NULL_BRUSH))
+                hOldBrush = SelectObject(OldBuffer, GetStockObject(NULL_BRUSH))
             End If
             Rectangle(OldBuffer, X1, Y1, X2, Y2)
+            SelectObject(OldBuffer, hOldPen)
+            SelectObject(OldBuffer, hOldBrush)
             DeleteObject(hPen)
             DeleteObject(hBrush)
             ReleaseDC(hWnd, OldBuffer)
         Else
-            SelectObject(hDC, hPen)
+            hOldPen = SelectObject(hDC, hPen)
             If Trans = False Then
-                SelectObject(hDC, hBrush)
+                hOldBrush = SelectObject(hDC, hBrush)
             Else
-                SelectObject(hDC, GetStockObject(NULL_BRUSH))
+                hOldBrush = SelectObject(hDC, GetStockObject(NULL_BRUSH))
             End If
             Rectangle(hDC, X1, Y1, X2, Y2)
+            SelectObject(hDC, hOldPen)
+            SelectObject(hDC, hOldBrush)
             DeleteObject(hPen)
             DeleteObject(hBrush)
         End If
@@ -182,29 +191,35 @@ Public Class cGDI
         Dim hPen As IntPtr
         Dim hBrush As IntPtr
         Dim OldBuffer As IntPtr
+        Dim hOldPen As IntPtr
+        Dim hOldBrush As IntPtr
 
         hPen = CreatePen(PS_SOLID, 1, F)
         hBrush = CreateSolidBrush(B)
         If Mode = False Then
             OldBuffer = GetDC(hWnd)
-            SelectObject(OldBuffer, hPen)
+            hOldPen = SelectObject(OldBuffer, hPen)
             If Trans = False Then
-                SelectObject(OldBuffer, hBrush)
+                hOldBrush = SelectObject(OldBuffer, hBrush)
             Else
-                SelectObject(OldBuffer, GetStockObject(NULL_BRUSH))
+                hOldBrush = SelectObject(OldBuffer, GetStockObject(NULL_BRUSH))
             End If
             Ellipse(OldBuffer, X1, Y1, X2, Y2)
+            SelectObject(OldBuffer, hOldPen)
+            SelectObject(OldBuffer, hOldBrush)
             DeleteObject(hPen)
             DeleteObject(hBrush)
             ReleaseDC(hWnd, OldBuffer)
         Else
-            SelectObject(hDC, hPen)
+            hOldPen = SelectObject(hDC, hPen)
             If Trans = False Then
-                SelectObject(hDC, hBrush)
+                hOldBrush = SelectObject(hDC, hBrush)
             Else
-                SelectObject(hDC, GetStockObject(NULL_BRUSH))
+                hOldBrush = SelectObject(hDC, GetStockObject(NULL_BRUSH))
             End If
             Ellipse(hDC, X1, Y1, X2, Y2)
+            SelectObject(hDC, hOldPen)
+            SelectObject(hDC, hOldBrush)
             DeleteObject(hPen)
             DeleteObject(hBrush)
         End If
@@ -279,12 +294,15 @@ Public Class cGDI
         Dim XX As Integer
         Dim YY As Integer
         Dim BMP As Bitmap
+        Dim Bild As Image
         Dim hDC As IntPtr
         Dim PixelFarbe As Color
 
         ' Image.FromFile throws on a missing or unreadable file. This happens before any GDI
         ' object for the slot is created.
-        BMP = New Bitmap(Image.FromFile(DateiName))
+        Bild = Image.FromFile(DateiName)
+        BMP = New Bitmap(Bild)
+        Bild.Dispose()
 
         hDC = GetDC(Nothing)
         MemoryBitmap(Buffer) = CreateCompatibleBitmap(hDC, BMP.Width, BMP.Height)
@@ -317,8 +335,8 @@ Public Class cGDI
 
     Public Sub UnLoadMemoryBitMap(ByVal Buffer As Byte)
 
-        DeleteObject(MemoryBitmap(Buffer))
         DeleteDC(MemoryBuffer(Buffer))
+        DeleteObject(MemoryBitmap(Buffer))
 
     End Sub
 
@@ -614,14 +632,18 @@ Public Class cGDI
 
         Dim hPen As IntPtr
         Dim hBrush As IntPtr
+        Dim hOldPen As IntPtr
+        Dim hOldBrush As IntPtr
 
         hPen = CreatePen(PS_SOLID, 1, RGBCol)
         hBrush = CreateSolidBrush(RGBCol)
-        SelectObject(MemoryBackBuffer, hPen)
-        SelectObject(MemoryBackBuffer, hBrush)
+        hOldPen = SelectObject(MemoryBackBuffer, hPen)
+        hOldBrush = SelectObject(MemoryBackBuffer, hBrush)
         ' GDI's Rectangle leaves out the right and bottom edge. (0,0,Breite,Hoehe) therefore
         ' covers exactly pixels 0..Breite-1 and 0..Hoehe-1.
         Rectangle(MemoryBackBuffer, 0, 0, MemoryBackBreite, MemoryBackHoehe)
+        SelectObject(MemoryBackBuffer, hOldPen)
+        SelectObject(MemoryBackBuffer, hOldBrush)
         DeleteObject(hPen)
         DeleteObject(hBrush)
 
@@ -645,8 +667,8 @@ Public Class cGDI
 
     Public Sub OffScreenFree(ByVal Buffer As Byte)
 
-        DeleteObject(MemoryBitmapmHDC(Buffer))
         DeleteDC(MemoryBuffermhDC(Buffer))
+        DeleteObject(MemoryBitmapmHDC(Buffer))
 
     End Sub
 

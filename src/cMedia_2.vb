@@ -86,10 +86,10 @@ Partial Public Class cMedia
     Private Const MIDAS_MODE_STEREO As Short = 2
     Private Const MIDAS_MODE_8BIT As Short = 4
     Private Const MIDAS_MODE_16BIT As Short = 8
-    Private Const MIDAS_MODE_8BIT_MONO As Boolean = (MIDAS_MODE_8BIT Or MIDAS_MODE_MONO)
-    Private Const MIDAS_MODE_8BIT_STEREO As Boolean = (MIDAS_MODE_8BIT Or MIDAS_MODE_STEREO)
-    Private Const MIDAS_MODE_16BIT_MONO As Boolean = (MIDAS_MODE_16BIT Or MIDAS_MODE_MONO)
-    Private Const MIDAS_MODE_16BIT_STEREO As Boolean = (MIDAS_MODE_16BIT Or MIDAS_MODE_STEREO)
+    Private Const MIDAS_MODE_8BIT_MONO As Short = (MIDAS_MODE_8BIT Or MIDAS_MODE_MONO)
+    Private Const MIDAS_MODE_8BIT_STEREO As Short = (MIDAS_MODE_8BIT Or MIDAS_MODE_STEREO)
+    Private Const MIDAS_MODE_16BIT_MONO As Short = (MIDAS_MODE_16BIT Or MIDAS_MODE_MONO)
+    Private Const MIDAS_MODE_16BIT_STEREO As Short = (MIDAS_MODE_16BIT Or MIDAS_MODE_STEREO)
     Private Const MIDAS_SAMPLE_NONE As Short = 0
     Private Const MIDAS_SAMPLE_8BIT_MONO As Short = 1
     Private Const MIDAS_SAMPLE_16BIT_MONO As Short = 2
@@ -145,7 +145,7 @@ Partial Public Class cMedia
     Private Declare Function MIDASsetOption Lib "midas11.dll" Alias "_MIDASsetOption@8" (ByVal soption As Integer, ByVal value As Integer) As Boolean
     Private Declare Function MIDASgetOption Lib "midas11.dll" Alias "_MIDASgetOption@4" (ByVal soption As Integer) As Integer
     Private Declare Function MIDASclose Lib "midas11.dll" Alias "_MIDASclose@0" () As Boolean
-    Private Declare Function MIDASsuspend Lib "midas11.dll" Alias "_MIDASclose@0" () As Boolean
+    Private Declare Function MIDASsuspend Lib "midas11.dll" Alias "_MIDASsuspend@0" () As Boolean
     Private Declare Function MIDASresume Lib "midas11.dll" Alias "_MIDASresume@0" () As Boolean
     Private Declare Function MIDASopenChannels Lib "midas11.dll" Alias "_MIDASopenChannels@4" (ByVal numChannels As Integer) As Boolean
     Private Declare Function MIDAScloseChannels Lib "midas11.dll" Alias "_MIDAScloseChannels@0" () As Boolean
@@ -190,7 +190,7 @@ Partial Public Class cMedia
     Private Declare Function MIDASsetStreamRate Lib "midas11.dll" Alias "_MIDASsetStreamRate@8" (ByVal stream As Integer, ByVal rate_Renamed As Integer) As Boolean
     Private Declare Function MIDASsetStreamVolume Lib "midas11.dll" Alias "_MIDASsetStreamVolume@8" (ByVal stream As Integer, ByVal volume As Integer) As Boolean
     Private Declare Function MIDASsetStreamPanning Lib "midas11.dll" Alias "_MIDASsetStreamPanning@8" (ByVal stream As Integer, ByVal panning As Integer) As Boolean
-    Private Declare Function MIDASgetStreamBytesBuffered Lib "midas11.dll" Alias "_MIDASgetStreamBytesBuffered@4" (ByVal stream As Integer) As Boolean
+    Private Declare Function MIDASgetStreamBytesBuffered Lib "midas11.dll" Alias "_MIDASgetStreamBytesBuffered@4" (ByVal stream As Integer) As Integer
     Private Declare Function MIDASpauseStream Lib "midas11.dll" Alias "_MIDASpauseStream@4" (ByVal stream As Integer) As Boolean
     Private Declare Function MIDASresumeStream Lib "midas11.dll" Alias "_MIDASresumeStream@4" (ByVal stream As Integer) As Boolean
 

@@ -39,6 +39,7 @@ Public Class cPOLY
        Public Sub PolygonDraw(ByVal hWnd As IntPtr, ByVal hDC As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal W As Integer, ByVal H As Integer, ByVal FC As Integer, ByVal BC As Integer, ByRef Buffer() As mFullScreenAPI.POINTAPI, ByVal Count As Short, ByVal Trans As Boolean, ByVal Mode As Boolean)
 
            Dim hPEN, hBrush, hDCfront As IntPtr
+           Dim hOldPen, hOldBrush As IntPtr
            Dim DrawBuffer() As mFullScreenAPI.POINTAPI
            Dim Verschiebung As Short
            Dim Radius_x, Radius_y As Integer
@@ -54,7 +55,7 @@ Public Class cPOLY
            If Mode = False Then
                'Fenster als Flächen-Ziel
                hDCfront = GetDC(hWnd)
-               SelectObject(hDCfront, hPEN)
+               hOldPen = SelectObject(hDCfront, hPEN)
 
                'Buffer Dim
                ReDim DrawBuffer(Count)
@@ -69,13 +70,15 @@ Public Class cPOLY
                If (Trans = False) Then
                    ' The brush must be selected before Polygon, because Polygon fills with the
                    ' DC's current brush and outlines with its current pen.
-                   SelectObject(hDCfront, hBrush)
-               Else : SelectObject(hDCfront, GetStockObject(NULL_BRUSH))
+                   hOldBrush = SelectObject(hDCfront, hBrush)
+               Else : hOldBrush = SelectObject(hDCfront, GetStockObject(NULL_BRUSH))
                End If
 
                ' Polygon is given Count as the point count, so it draws entries 0 to Count - 1
                ' and closes the figure itself.
                Polygon(hDCfront, DrawBuffer(0), Count)
+               SelectObject(hDCfront, hOldPen)
+               SelectObject(hDCfront, hOldBrush)
 
                DeleteObject(hPEN)
                DeleteObject(hBrush)
@@ -86,7 +89,7 @@ Public Class cPOLY
            Else
                'Bitmap als Flächen-Ziel
 
-               SelectObject(hDC, hPEN)
+               hOldPen = SelectObject(hDC, hPEN)
                'ReDIM DrawBuffer	
                ReDim DrawBuffer(Count)
 
@@ -96,12 +99,14 @@ Public Class cPOLY
                Next
 
                If (Trans = False) Then
-                   SelectObject(hDC, hBrush)
-               Else : SelectObject(hDC, GetStockObject(NULL_BRUSH))
+                   hOldBrush = SelectObject(hDC, hBrush)
+               Else : hOldBrush = SelectObject(hDC, GetStockObject(NULL_BRUSH))
                End If
 
                ' Drawing goes straight into the caller's DC, and that DC is not released here.
                Polygon(hDC, DrawBuffer(0), Count)
+               SelectObject(hDC, hOldPen)
+               SelectObject(hDC, hOldBrush)
 
                DeleteObject(hPEN)
                DeleteObject(hBrush)
@@ -184,8 +189,8 @@ Public Class cPOLY
 
            'Diese ist die Rotations Funktion	
            'Cos und Sin des Winkels setzen	
-           cos_w = Math.Cos(Winkel * 3.14 / 180)
-           sin_w = Math.Sin(Winkel * 3.14 / 180)
+           cos_w = Math.Cos(Winkel * Math.PI / 180)
+           sin_w = Math.Sin(Winkel * Math.PI / 180)
 
            For Verschiebung = 0 To Count
                'Kopiere Punkte	

@@ -96,7 +96,7 @@ Public Class cWinAuf
 			Case 4 : stColors = "16 Farben"
 			Case 8 : stColors = "256 Farben"
 			Case 16 : stColors = "HighColor, " & colorDepth & "-Bit Farben"
-			Case 24 : stColors = "HighColor, " & colorDepth & "-Bit Farben"
+			Case 24 : stColors = "TrueColor, " & colorDepth & "-Bit Farben"
 			Case 32 : stColors = "TrueColor, " & colorDepth & "-Bit Farben"
 		End Select
 
@@ -148,6 +148,7 @@ Public Class cWinAuf
 		Dim lSuccess As Int32
 		Dim AktDev As DEVMODE
 
+		AktDev.dmSize = Marshal.SizeOf(AktDev)
 		lSuccess = EnumDisplaySettings(0, ENUM_CURRENT_SETTINGS, AktDev)
 
 		SetScreen = AktDev

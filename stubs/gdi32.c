@@ -43,6 +43,9 @@ static XFontStruct *font;
 static XErrorHandler previous_handler;
 static Obj *objs;
 static int nobjs;
+/* Windows lets a process hold 10000 GDI objects at a time; creating one more fails. */
+enum { QUOTA = 10000 };
+static int nlive;
 
 static int on_x_error(Display *d, XErrorEvent *e)
 {
@@ -79,6 +82,8 @@ static int to_colorref(unsigned long pixel)
 static intptr_t new_obj(int kind)
 {
     int i;
+    if (nlive == QUOTA)
+        return 0;
     for (i = 0; i < nobjs && objs[i].kind != FREE; i++)
         ;
     if (i == nobjs) {
@@ -88,7 +93,14 @@ static intptr_t new_obj(int kind)
     }
     memset(&objs[i], 0, sizeof(Obj));
     objs[i].kind = kind;
+    nlive++;
     return i + 1;
+}
+
+static void free_obj(Obj *o)
+{
+    o->kind = FREE;
+    nlive--;
 }
 
 static Obj *get(int handle, int kind)
@@ -109,6 +121,8 @@ static intptr_t new_dc(Drawable drawable, int window)
     XGCValues v;
     intptr_t h = new_obj(DC);
     Obj *d = get(h, DC);
+    if (d == NULL)
+        return 0;
     d->drawable = drawable;
     d->window = window;
     /* A screen DC draws over and reads the windows on it; LineTo leaves out its end point. */
@@ -127,7 +141,7 @@ static intptr_t new_dc(Drawable drawable, int window)
 static void free_dc(Obj *d)
 {
     XFreeGC(dpy, d->gc);
-    d->kind = FREE;
+    free_obj(d);
 }
 
 /* The DC to draw on, or NULL when the handle is no DC or the DC has nothing to draw on. */
@@ -205,7 +219,8 @@ static int read_mode(void)
 
 int EnumDisplaySettingsA(int device_name, int mode_num, DEVMODE *dm)
 {
-    if (mode_num != -1 || !read_mode())
+    /* dmSize must give the size of the structure handed in, as the API asks. */
+    if (mode_num != -1 || dm->dmSize < (short)sizeof(DEVMODE) || !read_mode())
         return 0;
     *dm = mode;
     return 1;
@@ -316,7 +331,8 @@ intptr_t CreateCompatibleBitmap(int hdc, int width, int height)
     if (get(hdc, DC) == NULL || width < 1 || height < 1)
         return 0;
     root = DefaultRootWindow(dpy);
-    h = new_obj(BITMAP);
+    if ((h = new_obj(BITMAP)) == 0)
+        return 0;
     get(h, BITMAP)->pixmap = XCreatePixmap(dpy, root, width, height, DefaultDepth(dpy, DefaultScreen(dpy)));
     gc = XCreateGC(dpy, root, 0, NULL);
     XSetForeground(dpy, gc, 0);
@@ -330,8 +346,8 @@ intptr_t CreatePen(int style, int width, int color)
     intptr_t h;
     if (!open_display())
         return 0;
-    h = new_obj(PEN);
-    get(h, PEN)->color = color;
+    if ((h = new_obj(PEN)) != 0)
+        get(h, PEN)->color = color;
     return h;
 }
 
@@ -340,8 +356,8 @@ intptr_t CreateSolidBrush(int color)
     intptr_t h;
     if (!open_display())
         return 0;
-    h = new_obj(BRUSH);
-    get(h, BRUSH)->color = color;
+    if ((h = new_obj(BRUSH)) != 0)
+        get(h, BRUSH)->color = color;
     return h;
 }
 
@@ -378,22 +394,22 @@ int SelectObject(int hdc, int object)
     return old;
 }
 
+/* As in Windows, an object that a DC still holds is not deleted, and the call fails. */
 int DeleteObject(int object)
 {
     Obj *o;
     int i;
     if (object >= STOCK && object <= STOCK + NULL_PEN)
         return 1;
-    if ((o = get(object, BITMAP)) != NULL) {
-        for (i = 0; i < nobjs; i++)
-            if (objs[i].kind == DC && objs[i].bitmap == object) {
-                objs[i].bitmap = 0;
-                objs[i].drawable = None;
-            }
+    for (i = 0; i < nobjs; i++)
+        if (objs[i].kind == DC && (objs[i].bitmap == object || objs[i].pen.handle == object
+                                   || objs[i].brush.handle == object))
+            return 0;
+    if ((o = get(object, BITMAP)) != NULL)
         XFreePixmap(dpy, o->pixmap);
-    } else if ((o = get(object, PEN)) == NULL && (o = get(object, BRUSH)) == NULL)
+    else if ((o = get(object, PEN)) == NULL && (o = get(object, BRUSH)) == NULL)
         return 0;
-    o->kind = FREE;
+    free_obj(o);
     return 1;
 }
 

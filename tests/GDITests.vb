@@ -193,6 +193,57 @@ Public Class GDITests
     End Sub
 
     ''' <summary>
+    ''' Draws case Fall in colour C and reads the colour back: a line, rectangle, ellipse and
+    ''' polygon in a DC (0 to 3) and in the window (4 to 7), the back buffer, a picture slot and an
+    ''' off-screen slot, both loaded and freed again.
+    ''' </summary>
+    Private Function Zeichne(ByVal Fall As Integer, ByVal C As Integer) As Integer
+        Dim hDC As IntPtr = GDI.OffScreenPointer(1)
+        Dim hWnd As IntPtr = Fenster.Handle
+        Dim Mode As Boolean = Fall < 4
+        Dim Dreieck As mFullScreenAPI.POINTAPI() = {Nothing, New mFullScreenAPI.POINTAPI With {.X = 8}, New mFullScreenAPI.POINTAPI With {.Y = 8}, Nothing}
+        Select Case Fall
+            Case 0, 4 : GDI.DrawLinieGDI(hWnd, hDC, 0, 2, 4, 2, C, Mode)
+            Case 1, 5 : GDI.DrawRechteckGDI(hWnd, hDC, 0, 0, 4, 4, C, C, False, Mode)
+            Case 2, 6 : GDI.DrawEllipseGDI(hWnd, hDC, 0, 0, 5, 5, C, C, False, Mode)
+            Case 3, 7 : Call New cPOLY().PolygonDraw(hWnd, hDC, 4, 4, 8, 8, C, C, Dreieck, 3, False, Mode)
+            Case 8
+                GDI.ClearBackBuffer(C)
+                hDC = GDI.GetBackBufferPointer
+            Case 9
+                Dim Datei As String = IO.Path.Combine(IO.Path.GetTempPath(), C & ".png")
+                If Not IO.File.Exists(Datei) Then SchreibeBild(C & ".png", 1, 1, Function(X, Y) C)
+                GDI.LoadMemoryBitMap(4, Datei)
+                Zeichne = GDI.GetPixelGDI(Nothing, GDI.GetMemoryBitMapPointer(4), 0, 0, True)
+                GDI.UnLoadMemoryBitMap(4)
+                Return Zeichne
+            Case 10
+                GDI.OffScreenMake(5, 4, 4)
+                GDI.MakeMemoryFill(Nothing, GDI.OffScreenPointer(5), 4, 4, C, True)
+                Zeichne = GDI.GetPixelGDI(Nothing, GDI.OffScreenPointer(5), 2, 2, True)
+                GDI.OffScreenFree(5)
+                Return Zeichne
+        End Select
+        Return GDI.GetPixelGDI(hWnd, hDC, 2, 2, Fall < 4 OrElse Fall = 8)
+    End Function
+
+    ''' <summary>
+    ''' Windows lets a process hold 10000 GDI objects. A call that leaves a pen, brush or bitmap
+    ''' behind each time uses them all up in these rounds, and then draws in no new colour.
+    ''' </summary>
+    <Fact>
+    Sub ZeichnenUndFreigebenLassenNichtsZurueck()
+        GDI.Aktiviere(320, 200)
+        For Fall As Integer = 0 To 10
+            For Runde As Integer = 1 To 10000
+                Zeichne(Fall, ROT)
+            Next
+            Assert.Equal(BLAU, Zeichne(Fall, BLAU))
+        Next
+        GDI.Deaktiviere()
+    End Sub
+
+    ''' <summary>
     ''' A 320x32 font picture: every glyph cell is filled with its own colour (cell number + 1).
     ''' </summary>
     Private Function LadeFont() As cFont
@@ -264,7 +315,7 @@ Public Class GDITests
         Screen.ShowAufloesung()
         Uhr.Dispose()
         Assert.Contains(" Bildschirmauflösung " & vbTab & System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width & "x", Meldung)
-        Assert.Contains("HighColor, 24-Bit Farben", Meldung)
+        Assert.Contains("TrueColor, 24-Bit Farben", Meldung)
     End Sub
 
 End Class

@@ -43,7 +43,9 @@ Module Hilfe
     ''' </summary>
     Function Modus() As String
         Dim Methode As MethodInfo = GetType(cWinAuf).GetMethod("EnumDisplaySettings", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim Argumente As Object() = {0, -1, Activator.CreateInstance(Methode.GetParameters()(2).ParameterType.GetElementType())}
+        Dim Art As Type = Methode.GetParameters()(2).ParameterType.GetElementType()
+        Dim Argumente As Object() = {0, -1, Activator.CreateInstance(Art)}
+        Art.GetField("dmSize").SetValue(DirectCast(Argumente(2), ValueType), CShort(Runtime.InteropServices.Marshal.SizeOf(Art)))
         Methode.Invoke(Nothing, Argumente)
         Dim Feld = Function(Name As String) Argumente(2).GetType().GetField(Name).GetValue(Argumente(2))
         Return Feld("dmPelsWidth") & "x" & Feld("dmPelsHeight") & "x" & Feld("dmBitsPerPel")
