@@ -210,6 +210,7 @@ Public Class GDITests
             Case 8
                 GDI.ClearBackBuffer(C)
                 hDC = GDI.GetBackBufferPointer
+                Mode = True
             Case 9
                 Dim Datei As String = IO.Path.Combine(IO.Path.GetTempPath(), C & ".png")
                 If Not IO.File.Exists(Datei) Then SchreibeBild(C & ".png", 1, 1, Function(X, Y) C)
@@ -224,7 +225,7 @@ Public Class GDITests
                 GDI.OffScreenFree(5)
                 Return Zeichne
         End Select
-        Return GDI.GetPixelGDI(hWnd, hDC, 2, 2, Fall < 4 OrElse Fall = 8)
+        Return GDI.GetPixelGDI(hWnd, hDC, 2, 2, Mode)
     End Function
 
     ''' <summary>

@@ -47,7 +47,7 @@ Module Hilfe
         Dim Argumente As Object() = {0, -1, Activator.CreateInstance(Art)}
         Art.GetField("dmSize").SetValue(DirectCast(Argumente(2), ValueType), CShort(Runtime.InteropServices.Marshal.SizeOf(Art)))
         Methode.Invoke(Nothing, Argumente)
-        Dim Feld = Function(Name As String) Argumente(2).GetType().GetField(Name).GetValue(Argumente(2))
+        Dim Feld = Function(Name As String) Art.GetField(Name).GetValue(Argumente(2))
         Return Feld("dmPelsWidth") & "x" & Feld("dmPelsHeight") & "x" & Feld("dmBitsPerPel")
     End Function
 
