@@ -58,13 +58,13 @@ Partial Public Class cMedia
     ''' <summary>
     ''' Only one module is tracked; each LoadMidasModul overwrites this and PlayHandle.
     ''' </summary>
-    Private Module_Renamed As Integer
+    Private ModuleHandle As Integer
     Private PlayHandle As Integer
     ''' <summary>
-    ''' Slots 0 to 16 (17 entries), indexed by Nummer. Wave_Renamed keeps the loaded sample handle,
+    ''' Slots 0 to 16 (17 entries), indexed by Nummer. Wave_Sample keeps the loaded sample handle,
     ''' Wave_Handle the handle returned when it is played.
     ''' </summary>
-    Private Wave_Renamed(16) As Integer
+    Private Wave_Sample(16) As Integer
     Private Wave_Handle(16) As Integer
 
     Private Const MIDAS_OPTION_NONE As Short = 0
@@ -159,24 +159,24 @@ Partial Public Class cMedia
     Private Declare Function MIDASallocateChannel Lib "midas11.dll" Alias "_MIDASallocateChannel@0" () As Integer
     Private Declare Function MIDASfreeChannel Lib "midas11.dll" Alias "_MIDASfreeChannel@4" (ByVal channel As Integer) As Boolean
     Private Declare Function MIDASloadModule Lib "midas11.dll" Alias "_MIDASloadModule@4" (ByVal fileName As String) As Integer
-    Private Declare Function MIDASplayModule Lib "midas11.dll" Alias "_MIDASplayModule@8" (ByVal module_Renamed As Integer, ByVal loopSong As Boolean) As Integer
-    Private Declare Function MIDASplayModuleSection Lib "midas11.dll" Alias "_MIDASplayModuleSection@20" (ByVal module_Renamed As Integer, ByVal startPos As Integer, ByVal endPos As Integer, ByVal restartPos As Integer, ByVal loopSong As Boolean) As Integer
+    Private Declare Function MIDASplayModule Lib "midas11.dll" Alias "_MIDASplayModule@8" (ByVal moduleHandle As Integer, ByVal loopSong As Boolean) As Integer
+    Private Declare Function MIDASplayModuleSection Lib "midas11.dll" Alias "_MIDASplayModuleSection@20" (ByVal moduleHandle As Integer, ByVal startPos As Integer, ByVal endPos As Integer, ByVal restartPos As Integer, ByVal loopSong As Boolean) As Integer
     Private Declare Function MIDASstopModule Lib "midas11.dll" Alias "_MIDASstopModule@4" (ByVal playHandle As Integer) As Boolean
-    Private Declare Function MIDASfreeModule Lib "midas11.dll" Alias "_MIDASfreeModule@4" (ByVal module_Renamed As Integer) As Boolean
+    Private Declare Function MIDASfreeModule Lib "midas11.dll" Alias "_MIDASfreeModule@4" (ByVal moduleHandle As Integer) As Boolean
     Private Declare Function MIDASgetPlayStatus Lib "midas11.dll" Alias "_MIDASgetPlayStatus@8" (ByVal playHandle As Integer, ByRef status As MIDASplayStatus) As Boolean
     Private Declare Function MIDASsetPosition Lib "midas11.dll" Alias "_MIDASsetPosition@8" (ByVal playHandle As Integer, ByVal newPosition As Integer) As Boolean
     Private Declare Function MIDASsetMusicVolume Lib "midas11.dll" Alias "_MIDASsetMusicVolume@8" (ByVal playHandle As Integer, ByVal volume As Integer) As Boolean
-    Private Declare Function MIDASgetModuleInfo Lib "midas11.dll" Alias "_MIDASgetModuleInfo@8" (ByVal module_Renamed As Integer, ByRef info As MIDASmoduleInfo) As Boolean
-    Private Declare Function MIDASgetInstrumentInfo Lib "midas11.dll" Alias "_MIDASgetInstrumentInfo@12" (ByVal module_Renamed As Integer, ByVal instNum As Integer, ByRef info As MIDASinstrumentInfo) As Boolean
+    Private Declare Function MIDASgetModuleInfo Lib "midas11.dll" Alias "_MIDASgetModuleInfo@8" (ByVal moduleHandle As Integer, ByRef info As MIDASmoduleInfo) As Boolean
+    Private Declare Function MIDASgetInstrumentInfo Lib "midas11.dll" Alias "_MIDASgetInstrumentInfo@12" (ByVal moduleHandle As Integer, ByVal instNum As Integer, ByRef info As MIDASinstrumentInfo) As Boolean
     Private Declare Function MIDASfadeMusicChannel Lib "midas11.dll" Alias "_MIDASfadeMusicChannel@12" (ByVal playHandle As Integer, ByVal channel As Integer, ByVal fade As Integer) As Boolean
     Private Declare Function MIDASloadRawSample Lib "midas11.dll" Alias "_MIDASloadRawSample@12" (ByVal fileName As String, ByRef sampleType As Integer, ByRef loopSample As Integer) As Integer
     Private Declare Function MIDASloadWaveSample Lib "midas11.dll" Alias "_MIDASloadWaveSample@8" (ByVal fileName As String, ByVal loopSample As Integer) As Integer
     Private Declare Function MIDASfreeSample Lib "midas11.dll" Alias "_MIDASfreeSample@4" (ByVal sample As Integer) As Boolean
     Private Declare Function MIDASallocAutoEffectChannels Lib "midas11.dll" Alias "_MIDASallocAutoEffectChannels@4" (ByVal numChannels As Integer) As Boolean
     Private Declare Function MIDASfreeAutoEffectChannels Lib "midas11.dll" Alias "_MIDASfreeAutoEffectChannels@0" () As Boolean
-    Private Declare Function MIDASplaySample Lib "midas11.dll" Alias "_MIDASplaySample@24" (ByVal sample As Integer, ByVal channel As Integer, ByVal priority As Integer, ByVal rate_Renamed As Integer, ByVal volume As Integer, ByVal panning As Integer) As Integer
+    Private Declare Function MIDASplaySample Lib "midas11.dll" Alias "_MIDASplaySample@24" (ByVal sample As Integer, ByVal channel As Integer, ByVal priority As Integer, ByVal rate As Integer, ByVal volume As Integer, ByVal panning As Integer) As Integer
     Private Declare Function MIDASstopSample Lib "midas11.dll" Alias "_MIDASstopSample@4" (ByVal sample As Integer) As Boolean
-    Private Declare Function MIDASsetSampleRate Lib "midas11.dll" Alias "_MIDASsetSampleRate@8" (ByVal sample As Integer, ByVal rate_Renamed As Integer) As Boolean
+    Private Declare Function MIDASsetSampleRate Lib "midas11.dll" Alias "_MIDASsetSampleRate@8" (ByVal sample As Integer, ByVal rate As Integer) As Boolean
     Private Declare Function MIDASsetSampleVolume Lib "midas11.dll" Alias "_MIDASsetSampleVolume@8" (ByVal sample As Integer, ByVal volume As Integer) As Boolean
     Private Declare Function MIDASsetSamplePanning Lib "midas11.dll" Alias "_MIDASsetSamplePanning@8" (ByVal sample As Integer, ByVal panning As Integer) As Boolean
     Private Declare Function MIDASsetSamplePriority Lib "midas11.dll" Alias "_MIDASsetSamplePriority@8" (ByVal sample As Integer, ByVal priority As Integer) As Boolean
@@ -187,7 +187,7 @@ Partial Public Class cMedia
     Private Declare Function MIDASplayStreamPolling Lib "midas11.dll" Alias "_MIDASplayStreamPolling@12" (ByVal sampleType As Integer, ByVal sampleRate As Integer, ByVal bufferLength As Integer) As Integer
     Private Declare Function MIDASfeedStreamData Lib "midas11.dll" Alias "_MIDASfeedStreamData@16" (ByVal stream As Integer, ByVal data As Integer, ByVal numBytes As Integer, ByVal feedAll As Boolean) As Integer
     Private Declare Function MIDASremoveEchoEffect Lib "midas11.dll" Alias "_MIDASremoveEchoEffect@4" (ByRef echoHandle As Integer) As Boolean
-    Private Declare Function MIDASsetStreamRate Lib "midas11.dll" Alias "_MIDASsetStreamRate@8" (ByVal stream As Integer, ByVal rate_Renamed As Integer) As Boolean
+    Private Declare Function MIDASsetStreamRate Lib "midas11.dll" Alias "_MIDASsetStreamRate@8" (ByVal stream As Integer, ByVal rate As Integer) As Boolean
     Private Declare Function MIDASsetStreamVolume Lib "midas11.dll" Alias "_MIDASsetStreamVolume@8" (ByVal stream As Integer, ByVal volume As Integer) As Boolean
     Private Declare Function MIDASsetStreamPanning Lib "midas11.dll" Alias "_MIDASsetStreamPanning@8" (ByVal stream As Integer, ByVal panning As Integer) As Boolean
     Private Declare Function MIDASgetStreamBytesBuffered Lib "midas11.dll" Alias "_MIDASgetStreamBytesBuffered@4" (ByVal stream As Integer) As Integer
@@ -228,8 +228,8 @@ Partial Public Class cMedia
         On Error Resume Next
         ' A second call replaces both handles, and FreeMidasModul then reaches only the newest
         ' module, so free the current one before loading another.
-        Module_Renamed = MIDASloadModule(DateiName)
-        PlayHandle = MIDASplayModule(Module_Renamed, Loops)
+        ModuleHandle = MIDASloadModule(DateiName)
+        PlayHandle = MIDASplayModule(ModuleHandle, Loops)
         ' Volume is set on the play handle, after playback has started.
         ER = -(MIDASsetMusicVolume(PlayHandle, Volume))
     End Sub
@@ -239,7 +239,7 @@ Partial Public Class cMedia
         ' Stop uses the play handle and free uses the module handle; both come from the last
         ' LoadMidasModul.
         ER = -(MIDASstopModule(PlayHandle))
-        ER = -(MIDASfreeModule(Module_Renamed))
+        ER = -(MIDASfreeModule(ModuleHandle))
     End Sub
 
     ''' <summary>
@@ -248,7 +248,7 @@ Partial Public Class cMedia
     ''' </summary>
     Public Sub LoadMidasWave(ByVal Nummer As Byte, ByVal DateiName As String, ByVal Loops As Boolean)
         On Error Resume Next
-        Wave_Renamed(Nummer) = MIDASloadWaveSample(DateiName, Loops)
+        Wave_Sample(Nummer) = MIDASloadWaveSample(DateiName, Loops)
     End Sub
 
     Public Sub PlayMidasWave(ByVal Nummer As Byte, ByVal Kanal As Byte, ByVal Frequenz As Integer, ByVal Fade As Short, ByVal Volume As Byte)
@@ -256,7 +256,7 @@ Partial Public Class cMedia
         ' Plays on channel Kanal with priority 0; Frequenz is the playback rate and Fade the
         ' panning. Playing the same Nummer again overwrites its play handle, so only the latest
         ' playback can be stopped or adjusted.
-        Wave_Handle(Nummer) = MIDASplaySample(Wave_Renamed(Nummer), Kanal, 0, Frequenz, Volume, Fade)
+        Wave_Handle(Nummer) = MIDASplaySample(Wave_Sample(Nummer), Kanal, 0, Frequenz, Volume, Fade)
     End Sub
 
     Public Sub StoppMidasWave(ByVal Nummer As Byte)
@@ -269,7 +269,7 @@ Partial Public Class cMedia
     Public Sub FreeMidasWave(ByVal Nummer As Byte)
         On Error Resume Next
         ' Frees the loaded sample; the play handle in Wave_Handle is left unchanged.
-        ER = -(MIDASfreeSample(Wave_Renamed(Nummer)))
+        ER = -(MIDASfreeSample(Wave_Sample(Nummer)))
     End Sub
 
     Public Sub VolumeMidasWave(ByVal Nummer As Byte, ByVal Volume As Byte)
