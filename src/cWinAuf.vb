@@ -80,14 +80,13 @@ Public Class cWinAuf
 		Dim colorDepth As Int32
 		Dim hDC As Int32
 		Dim stColors As String
-		Dim hRet As Int32
 
 		' Bildschirmkapazität
 		hDC = GetDC(0)
 		' colorDepth is the product of two device capability values and is read as bits per
 		' pixel below.
 		colorDepth = GetDeviceCaps(hDC, 12) * GetDeviceCaps(hDC, 14)
-		hRet = ReleaseDC(0, hDC)
+		ReleaseDC(0, hDC)
 
 		' Any other value leaves stColors as Nothing, and the message then shows an empty
 		' colour entry.
@@ -111,7 +110,6 @@ Public Class cWinAuf
 		Dim Aufloesung As String
 		Dim colorDepth As Int32
 		Dim hDC As Int32
-		Dim hRet As Int32
 		Dim RetAufloesung As Boolean = False
 
 		Aufloesung = Screen.PrimaryScreen.Bounds.Width & "x" & Screen.PrimaryScreen.Bounds.Height
@@ -119,7 +117,7 @@ Public Class cWinAuf
 		' Bildschirmkapazität
 		hDC = GetDC(0)
 		colorDepth = GetDeviceCaps(hDC, 12) * GetDeviceCaps(hDC, 14)
-		hRet = ReleaseDC(0, hDC)
+		ReleaseDC(0, hDC)
 
 		' True only when the text matches exactly, for example "800x600" with no spaces, and
 		' the depth is equal.
@@ -157,14 +155,13 @@ Public Class cWinAuf
 			' Bitfeld von ChangeDisplaySettings setzen
 			If B = 0 Then
 				AktDev.dmDisplayFrequency = 60
-				' dmFields tells ChangeDisplaySettings which members to read. &H80000 and
-				' &H100000 equal DM_PELSWIDTH and DM_PELSHEIGHT.
-				AktDev.dmFields = &H80000 Or &H100000 Or DM_DISPLAYFREQUENCY
+				' dmFields tells ChangeDisplaySettings which members to read.
+				AktDev.dmFields = DM_PELSWIDTH Or DM_PELSHEIGHT Or DM_DISPLAYFREQUENCY
 				AktDev.dmPelsWidth = X
 				AktDev.dmPelsHeight = Y
 			Else
 				AktDev.dmDisplayFrequency = 60
-				AktDev.dmFields = &H40000 Or &H80000 Or &H100000 Or DM_DISPLAYFREQUENCY
+				AktDev.dmFields = DM_BITSPERPEL Or DM_PELSWIDTH Or DM_PELSHEIGHT Or DM_DISPLAYFREQUENCY
 				AktDev.dmPelsWidth = X
 				AktDev.dmPelsHeight = Y
 				AktDev.dmBitsPerPel = B
@@ -180,8 +177,6 @@ Public Class cWinAuf
 				Beep()
 			End If
 		End If
-
-		Exit Function
 	End Function
 
 	Private Sub ResScreen(ByVal TheDevAlt As DEVMODE)
