@@ -53,8 +53,8 @@ Public Class cGDI
     ''' Slots for OffScreenMake. These are separate from the picture slots, so picture slot 3 and
     ''' off-screen slot 3 never share handles.
     ''' </summary>
-    Private MemoryBuffermhDC(0 To 255) As IntPtr
-    Private MemoryBitmapmHDC(0 To 255) As IntPtr
+    Private OffScreenBuffer(0 To 255) As IntPtr
+    Private OffScreenBitmap(0 To 255) As IntPtr
     Private MemoryWinBuffer As IntPtr
     Private MemoryWinBitmap As IntPtr
     Private MemoryBackBuffer As IntPtr
@@ -63,8 +63,6 @@ Public Class cGDI
     Private MemoryWinHoehe As Integer
     Private MemoryBackBreite As Integer
     Private MemoryBackHoehe As Integer
-    Private waW As Integer
-    Private waH As Integer
     Private MemoryBitMapBreite(0 To 255) As Integer
     Private MemoryBitMapHoehe(0 To 255) As Integer
 
@@ -87,11 +85,8 @@ Public Class cGDI
         MemoryBackBuffer = CreateCompatibleDC(Nothing)
         SelectObject(MemoryBackBuffer, MemoryBackBitmap)
 
-        waW = Screen.PrimaryScreen.Bounds.Width
-        waH = Screen.PrimaryScreen.Bounds.Height
-
-        MemoryWinBreite = waW
-        MemoryWinHoehe = waH
+        MemoryWinBreite = Screen.PrimaryScreen.Bounds.Width
+        MemoryWinHoehe = Screen.PrimaryScreen.Bounds.Height
         hDC = GetDC(Nothing)
         MemoryWinBitmap = CreateCompatibleBitmap(hDC, MemoryWinBreite, MemoryWinHoehe)
         ReleaseDC(Nothing, hDC)
@@ -364,10 +359,10 @@ Public Class cGDI
 
         If Mode = False Then
             OldBuffer = GetDC(hWnd)
-            BitBlt(OldBuffer, AnX, AnY, Breite, Hoehe, MemoryBuffer(Buffer), VonX, VonY, cGDI.SRCCOPY)
+            BitBlt(OldBuffer, AnX, AnY, Breite, Hoehe, MemoryBuffer(Buffer), VonX, VonY, SRCCOPY)
             ReleaseDC(hWnd, OldBuffer)
         Else
-            BitBlt(hDC, AnX, AnY, Breite, Hoehe, MemoryBuffer(Buffer), VonX, VonY, cGDI.SRCCOPY)
+            BitBlt(hDC, AnX, AnY, Breite, Hoehe, MemoryBuffer(Buffer), VonX, VonY, SRCCOPY)
         End If
 
     End Sub
@@ -378,10 +373,10 @@ Public Class cGDI
 
         If Mode = False Then
             OldBuffer = GetDC(hWnd)
-            StretchBlt(OldBuffer, AnX, AnY, AnB, AnH, MemoryBuffer(Buffer), VonX, VonY, VonB, VonH, cGDI.SRCCOPY)
+            StretchBlt(OldBuffer, AnX, AnY, AnB, AnH, MemoryBuffer(Buffer), VonX, VonY, VonB, VonH, SRCCOPY)
             ReleaseDC(hWnd, OldBuffer)
         Else
-            StretchBlt(hDC, AnX, AnY, AnB, AnH, MemoryBuffer(Buffer), VonX, VonY, VonB, VonH, cGDI.SRCCOPY)
+            StretchBlt(hDC, AnX, AnY, AnB, AnH, MemoryBuffer(Buffer), VonX, VonY, VonB, VonH, SRCCOPY)
         End If
 
     End Sub
@@ -545,8 +540,8 @@ Public Class cGDI
         Dim Farbe As Integer
         Dim X As Integer
         Dim Y As Integer
-        Dim XX As Integer
-        Dim YY As Integer
+        Dim QX As Integer
+        Dim DX As Integer
         Dim QY As Integer
         Dim DY As Integer
 
@@ -554,13 +549,13 @@ Public Class cGDI
         DY = DesCY
         Farbe = 0
         For Y = 1 To Hoehe
-            XX = QuellX
-            YY = DesCX
+            QX = QuellX
+            DX = DesCX
             For X = 1 To Breite
-                Farbe = GetPixelGDI(QuellhWnd, QuellhDC, XX, QY, QuellMode)
-                SetPixelGDI(DesChWnd, DesChDC, YY, DY, Farbe, DesCMode)
-                XX = XX + 1
-                YY = YY + 1
+                Farbe = GetPixelGDI(QuellhWnd, QuellhDC, QX, QY, QuellMode)
+                SetPixelGDI(DesChWnd, DesChDC, DX, DY, Farbe, DesCMode)
+                QX = QX + 1
+                DX = DX + 1
             Next
             QY = QY + 1
             DY = DY + 1
@@ -577,8 +572,8 @@ Public Class cGDI
         Dim Farbe As Integer
         Dim X As Integer
         Dim Y As Integer
-        Dim XX As Integer
-        Dim YY As Integer
+        Dim QX As Integer
+        Dim DX As Integer
         Dim QY As Integer
         Dim DY As Integer
 
@@ -586,13 +581,13 @@ Public Class cGDI
         DY = DesCY
         Farbe = 0
         For Y = 1 To Hoehe
-            XX = QuellX
-            YY = DesCX
+            QX = QuellX
+            DX = DesCX
             For X = 1 To Breite
-                Farbe = GetPixelGDI(QuellhWnd, QuellhDC, XX, QY, QuellMode)
-                If Farbe <> ColorKey Then SetPixelGDI(DesChWnd, DesChDC, YY, DY, Farbe, DesCMode)
-                XX = XX + 1
-                YY = YY + 1
+                Farbe = GetPixelGDI(QuellhWnd, QuellhDC, QX, QY, QuellMode)
+                If Farbe <> ColorKey Then SetPixelGDI(DesChWnd, DesChDC, DX, DY, Farbe, DesCMode)
+                QX = QX + 1
+                DX = DX + 1
             Next
             QY = QY + 1
             DY = DY + 1
@@ -620,7 +615,7 @@ Public Class cGDI
         Dim hDC As IntPtr
 
         hDC = GetDC(hWnd)
-        BitBlt(hDC, 0, 0, MemoryBackBreite, MemoryBackHoehe, MemoryBackBuffer, 0, 0, cGDI.SRCCOPY)
+        BitBlt(hDC, 0, 0, MemoryBackBreite, MemoryBackHoehe, MemoryBackBuffer, 0, 0, SRCCOPY)
         ReleaseDC(hWnd, hDC)
 
     End Sub
@@ -658,26 +653,23 @@ Public Class cGDI
         Dim hDC As IntPtr
 
         hDC = GetDC(Nothing)
-        MemoryBitmapmHDC(Buffer) = CreateCompatibleBitmap(hDC, Breite, Hoehe)
+        OffScreenBitmap(Buffer) = CreateCompatibleBitmap(hDC, Breite, Hoehe)
         ReleaseDC(Nothing, hDC)
-        MemoryBuffermhDC(Buffer) = CreateCompatibleDC(Nothing)
-        SelectObject(MemoryBuffermhDC(Buffer), MemoryBitmapmHDC(Buffer))
+        OffScreenBuffer(Buffer) = CreateCompatibleDC(Nothing)
+        SelectObject(OffScreenBuffer(Buffer), OffScreenBitmap(Buffer))
 
     End Sub
 
     Public Sub OffScreenFree(ByVal Buffer As Byte)
 
-        DeleteDC(MemoryBuffermhDC(Buffer))
-        DeleteObject(MemoryBitmapmHDC(Buffer))
+        DeleteDC(OffScreenBuffer(Buffer))
+        DeleteObject(OffScreenBitmap(Buffer))
 
     End Sub
 
     Public Function OffScreenPointer(ByVal Buffer As Byte) As IntPtr
 
-        Dim Pointer As IntPtr
-
-        Pointer = MemoryBuffermhDC(Buffer)
-        Return Pointer
+        Return OffScreenBuffer(Buffer)
 
     End Function
 
