@@ -2,8 +2,8 @@
 ''' Draws text from a font bitmap of 16 by 16 glyphs laid out in two rows of 20.
 ''' </summary>
 Public Class cFont
-    Private XFontHohl(40) As Integer
-    Private YFontHohl(40) As Integer
+    Private XFontZelle(40) As Integer
+    Private YFontZelle(40) As Integer
 
     Private FontBreite As Integer
     Private FontHöhe As Integer
@@ -44,8 +44,8 @@ Public Class cFont
         For Z = 1 To 2
             Dim StartX As Integer = 0
             For I = 1 To 20
-                XFontHohl(A) = StartX
-                YFontHohl(A) = StartY
+                XFontZelle(A) = StartX
+                YFontZelle(A) = StartY
                 StartX = StartX + FontBreite
                 A = A + 1
             Next
@@ -60,85 +60,85 @@ Public Class cFont
     Public Sub ZeichenAusgabe(ByVal X As Integer, ByVal Y As Integer, ByVal C As Char, ByVal ShDCB As IntPtr, ByVal ShDCM As IntPtr, ByVal DhDC As IntPtr, ByVal Mode As Boolean)
         Select Case CChar(StrConv(C, vbLowerCase))
             Case "a"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(00), YFontHohl(00), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(00), YFontZelle(00), FontBreite, FontHöhe, Mode)
             Case "b"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(01), YFontHohl(01), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(01), YFontZelle(01), FontBreite, FontHöhe, Mode)
             Case "c"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(02), YFontHohl(02), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(02), YFontZelle(02), FontBreite, FontHöhe, Mode)
             Case "d"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(03), YFontHohl(03), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(03), YFontZelle(03), FontBreite, FontHöhe, Mode)
             Case "e"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(04), YFontHohl(04), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(04), YFontZelle(04), FontBreite, FontHöhe, Mode)
             Case "f"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(05), YFontHohl(05), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(05), YFontZelle(05), FontBreite, FontHöhe, Mode)
             Case "g"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(06), YFontHohl(06), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(06), YFontZelle(06), FontBreite, FontHöhe, Mode)
             Case "h"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(07), YFontHohl(07), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(07), YFontZelle(07), FontBreite, FontHöhe, Mode)
             Case "i"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(08), YFontHohl(08), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(08), YFontZelle(08), FontBreite, FontHöhe, Mode)
             Case "j"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(09), YFontHohl(09), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(09), YFontZelle(09), FontBreite, FontHöhe, Mode)
             Case "k"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(10), YFontHohl(10), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(10), YFontZelle(10), FontBreite, FontHöhe, Mode)
             Case "l"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(11), YFontHohl(11), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(11), YFontZelle(11), FontBreite, FontHöhe, Mode)
             Case "m"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(12), YFontHohl(12), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(12), YFontZelle(12), FontBreite, FontHöhe, Mode)
             Case "n"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(13), YFontHohl(13), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(13), YFontZelle(13), FontBreite, FontHöhe, Mode)
             Case "o"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(14), YFontHohl(14), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(14), YFontZelle(14), FontBreite, FontHöhe, Mode)
             Case "p"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(15), YFontHohl(15), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(15), YFontZelle(15), FontBreite, FontHöhe, Mode)
             Case "q"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(16), YFontHohl(16), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(16), YFontZelle(16), FontBreite, FontHöhe, Mode)
             Case "r"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(17), YFontHohl(17), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(17), YFontZelle(17), FontBreite, FontHöhe, Mode)
             Case "s"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(18), YFontHohl(18), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(18), YFontZelle(18), FontBreite, FontHöhe, Mode)
             Case "t"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(19), YFontHohl(19), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(19), YFontZelle(19), FontBreite, FontHöhe, Mode)
             Case "u"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(20), YFontHohl(20), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(20), YFontZelle(20), FontBreite, FontHöhe, Mode)
             Case "v"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(21), YFontHohl(21), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(21), YFontZelle(21), FontBreite, FontHöhe, Mode)
             Case "w"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(22), YFontHohl(22), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(22), YFontZelle(22), FontBreite, FontHöhe, Mode)
             Case "x"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(23), YFontHohl(23), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(23), YFontZelle(23), FontBreite, FontHöhe, Mode)
             Case "y"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(24), YFontHohl(24), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(24), YFontZelle(24), FontBreite, FontHöhe, Mode)
             Case "z"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(25), YFontHohl(25), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(25), YFontZelle(25), FontBreite, FontHöhe, Mode)
             Case "1"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(26), YFontHohl(26), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(26), YFontZelle(26), FontBreite, FontHöhe, Mode)
             Case "2"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(27), YFontHohl(27), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(27), YFontZelle(27), FontBreite, FontHöhe, Mode)
             Case "3"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(28), YFontHohl(28), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(28), YFontZelle(28), FontBreite, FontHöhe, Mode)
             Case "4"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(29), YFontHohl(29), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(29), YFontZelle(29), FontBreite, FontHöhe, Mode)
             Case "5"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(30), YFontHohl(30), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(30), YFontZelle(30), FontBreite, FontHöhe, Mode)
             Case "6"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(31), YFontHohl(31), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(31), YFontZelle(31), FontBreite, FontHöhe, Mode)
             Case "7"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(32), YFontHohl(32), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(32), YFontZelle(32), FontBreite, FontHöhe, Mode)
             Case "8"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(33), YFontHohl(33), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(33), YFontZelle(33), FontBreite, FontHöhe, Mode)
             Case "9"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(34), YFontHohl(34), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(34), YFontZelle(34), FontBreite, FontHöhe, Mode)
             Case "0"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(35), YFontHohl(35), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(35), YFontZelle(35), FontBreite, FontHöhe, Mode)
             Case "."c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(36), YFontHohl(36), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(36), YFontZelle(36), FontBreite, FontHöhe, Mode)
             Case " "c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(37), YFontHohl(37), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(37), YFontZelle(37), FontBreite, FontHöhe, Mode)
             Case "|"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(38), YFontHohl(38), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(38), YFontZelle(38), FontBreite, FontHöhe, Mode)
             Case "@"c
-                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontHohl(39), YFontHohl(39), 16, 16, Mode)
+                KopiereMemoryBlock(ShDCB, ShDCM, DhDC, X, Y, XFontZelle(39), YFontZelle(39), FontBreite, FontHöhe, Mode)
         End Select
     End Sub
 
@@ -148,7 +148,6 @@ Public Class cFont
     ''' character without a glyph still advances 16 pixels.
     ''' </summary>
     Public Sub TextAusgabe(ByVal X As Integer, ByVal Y As Integer, ByVal Text As String, ByVal Center As Boolean, ByVal ShDCB As IntPtr, ByVal ShDCM As IntPtr, ByVal DhDC As IntPtr, ByVal Mode As Boolean, ByVal ScreenBreite As Integer)
-        Dim NewX As Integer
         Dim MiniChar As Char
         Dim I As Short
         Dim N As Short
@@ -156,15 +155,12 @@ Public Class cFont
         If Center = True Then
             ' The division is floating point and is rounded when stored in the Integer. On a 320
             ' wide screen, any line over 20 characters starts at a negative X.
-            NewX = (ScreenBreite / 2) - ((N * 16) / 2)
-        Else
-            NewX = X
+            X = (ScreenBreite / 2) - ((N * FontBreite) / 2)
         End If
-        X = NewX
         For I = 1 To N
             MiniChar = CChar(Mid(Text, I, 1))
             ZeichenAusgabe(X, Y, MiniChar, ShDCB, ShDCM, DhDC, Mode)
-            X = X + 16
+            X = X + FontBreite
         Next
     End Sub
 
@@ -188,12 +184,10 @@ Public Class cFont
         If Asci = 8 Then
             ' On empty text, backspace does nothing.
             If Len(FontBackup) > 0 Then
-                Dim TempFontBackup As String = Left(FontBackup, Len(FontBackup) - 1)
-                FontBackup = TempFontBackup
+                FontBackup = Left(FontBackup, Len(FontBackup) - 1)
             End If
         End If
 
-        Asci = Nothing
         TextAusgabe(X, Y, FontBackup, Center, ShDCB, ShDCM, DhDC, Mode, ScreenBreite)
 
         Return FontBackup
