@@ -314,17 +314,12 @@ Public Class FastVGAAnimation
     Function LeseObjektCollision(ByVal SelfObjektNummer As Byte, ByVal OtherObjektNummer As Byte) As Boolean
         Dim Self As ObjektType = Objekt(SelfObjektNummer)
         Dim Other As ObjektType = Objekt(OtherObjektNummer)
-        Dim Selfbreite, Selfhöhe, Otherbreite, Otherhöhe As Integer
-        Selfbreite = Self.Breite
-        Selfhöhe = Self.Höhe
-        Otherbreite = Other.Breite
-        Otherhöhe = Other.Höhe
         Dim colls As Boolean = False
         If Self.Enabled = True AndAlso Other.Enabled = True Then
             ' The / operator gives a fractional centre. Self at X 0 with width 5 has centre 2.5,
             ' which hits Other at X 2 with width 1 (2 to 3).
-            If Self.X + Selfbreite / 2 >= Other.X AndAlso Self.X + Selfbreite / 2 <= Other.X + Otherbreite Then
-                If Self.Y + Selfhöhe / 2 >= Other.Y AndAlso Self.Y + Selfhöhe / 2 <= Other.Y + Otherhöhe Then
+            If Self.X + Self.Breite / 2 >= Other.X AndAlso Self.X + Self.Breite / 2 <= Other.X + Other.Breite Then
+                If Self.Y + Self.Höhe / 2 >= Other.Y AndAlso Self.Y + Self.Höhe / 2 <= Other.Y + Other.Höhe Then
                     colls = True
                 End If
             End If
@@ -339,8 +334,7 @@ Public Class FastVGAAnimation
     ''' This makes the slot reservable again.
     ''' </summary>
     Sub ObjektFreigabe(ByVal ObjektNummer As Byte)
-        Dim Objektdata As New ObjektType
-        Objekt(ObjektNummer) = Objektdata
+        Objekt(ObjektNummer) = New ObjektType
     End Sub
     ''' <summary>
     ''' Returns the first slot from 1 up whose Idee is empty. Slot 0 is never handed out, so 0 means
