@@ -193,9 +193,6 @@ Public Class cPOLY
            sin_w = Math.Sin(Winkel * Math.PI / 180)
 
            For Verschiebung = 0 To Count
-               'Kopiere Punkte	
-               Buffer(Verschiebung).X = Buffer(Verschiebung).X
-               Buffer(Verschiebung).Y = Buffer(Verschiebung).Y
                ' The old X and Y are saved first, because X is overwritten before the new Y is
                ' computed from it.
                X = Buffer(Verschiebung).X
