@@ -122,8 +122,7 @@ Public Class FullScreenAPI
     Private MyPalette(16) As Integer
 
     Function MakeRGBColor(ByVal R As Byte, ByVal G As Byte, ByVal B As Byte) As Integer
-        Dim TheRGB As Integer = RGB(R, G, B)
-        Return TheRGB
+        Return RGB(R, G, B)
     End Function
 
     Private Sub SetColorPalette()

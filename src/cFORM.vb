@@ -60,7 +60,6 @@ Public Class cFORM
     ''' overwritten.
     ''' </summary>
     Private Sub cFORM_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        KeyAsciCode = Nothing
         KeyAsciCode = e.KeyChar
     End Sub
 
