@@ -4,7 +4,7 @@ Public Class FastVGAAnimation
     ''' from the array is an independent value.
     ''' </summary>
     Private Structure ObjektType
-        Dim Visiblend As Boolean
+        Dim Visible As Boolean
         Dim Enabled As Boolean
         Dim Pause, PauseI As Byte
         Dim AnimS, AnimE, AnimI As Byte
@@ -78,7 +78,7 @@ Public Class FastVGAAnimation
     ''' </summary>
     Sub SetzeObjekt(ByVal X As Integer, ByVal Y As Integer, ByVal SXP As Integer, ByVal SYP As Integer, ByVal Richtung As Byte, ByVal Breite As Integer, ByVal Höhe As Integer, ByVal ObjektNummer As Byte)
         Objekt(ObjektNummer).Enabled = True
-        Objekt(ObjektNummer).Visiblend = True
+        Objekt(ObjektNummer).Visible = True
         Objekt(ObjektNummer).X = X
         Objekt(ObjektNummer).Y = Y
         Objekt(ObjektNummer).XSP = SXP
@@ -197,7 +197,7 @@ Public Class FastVGAAnimation
         Objekt(ObjektNummer).Steuerrung = Wert
     End Sub
     Sub SetzeVisibled(ByVal Wert As Boolean, ByVal ObjektNummer As Byte)
-        Objekt(ObjektNummer).Visiblend = Wert
+        Objekt(ObjektNummer).Visible = Wert
     End Sub
     Sub SetzeEnabled(ByVal Wert As Boolean, ByVal ObjektNummer As Byte)
         Objekt(ObjektNummer).Enabled = Wert
@@ -206,7 +206,7 @@ Public Class FastVGAAnimation
         Return Objekt(ObjektNummer).Steuerrung
     End Function
     Function LeseVisibled(ByVal ObjektNummer As Byte) As Boolean
-        Return Objekt(ObjektNummer).Visiblend
+        Return Objekt(ObjektNummer).Visible
     End Function
     Function LeseEnabled(ByVal ObjektNummer As Byte) As Boolean
         Return Objekt(ObjektNummer).Enabled
@@ -341,16 +341,16 @@ Public Class FastVGAAnimation
     ''' no slot was free. Idee is not set here, so the caller must set it to claim the slot.
     ''' </summary>
     Function ObjektReservieren() As Byte
-        Dim tmp As Byte = 0
+        Dim FreieNummer As Byte = 0
         ' A Short counter is needed because a Byte loop variable would overflow when incremented
         ' past 255.
-        For aI As Short = 1 To ObjektMax
-            If Objekt(aI).Idee = ("") Then
-                tmp = CByte(aI)
+        For Nummer As Short = 1 To ObjektMax
+            If Objekt(Nummer).Idee = "" Then
+                FreieNummer = CByte(Nummer)
                 Exit For
             End If
         Next
-        Return tmp
+        Return FreieNummer
     End Function
     ''' <summary>
     ''' Returns True once every Delay+1 calls and then restarts the count. Delay 0 returns True on
